@@ -68,4 +68,8 @@ Public Class Crc16Ccitt
         Next i
     End Sub 'New 
 End Class 'Crc16Ccitt 
+
+Public Enum InitialCrcValue
+    Zeros = 0
+End Enum
 End Namespace
