@@ -263,7 +263,7 @@ Public Class frmmain
                 Return
 
             End If
-            Label2.ForeColor = Color.Black
+            Label1.ForeColor = Color.Black
             Console.WriteLine("What the fuch")
             Open_serialport() 'Open serial ports
 
