@@ -96,6 +96,32 @@ Public Class BoardTests
         Assert.False(form.SerialPort.IsOpen)
     End Sub
 
+    <Fact>
+    Sub DownloadSendsTheFileAndRunsTheApplicationWhenAsked()
+        Dim file As String = board.Firmware(Board.ID, 2500)
+        Connect(file)
+        Assert.Equal({"Download to target successful"}, Ui.Messages(Sub() form.btndownload.PerformClick()))
+        Assert.Equal(IO.File.ReadAllBytes(file), IO.File.ReadAllBytes(IO.Path.Combine(board.Received, IO.Path.GetFileName(file))))
+        Assert.Equal(form.Progress.Maximum, form.Progress.Value)
+        Assert.True(form.btndownload.Enabled AndAlso form.GroupBox2.Enabled)
+
+        Ui.Run(Sub() form.chkrun.Checked = True)
+        Assert.Equal({"Download to target successful"}, Ui.Messages(Sub() form.btndownload.PerformClick()))
+        Assert.Equal("run", board.Log("run").Last())
+        Assert.False(form.SerialPort.IsOpen)
+        Assert.True(form.btnconnect.Enabled)
+    End Sub
+
+    <Fact>
+    Sub DownloadFailsWhenTheBoardCancels()
+        Dim file As String = board.Firmware(Board.ID)
+        ' rb cannot write the file over a folder of the same name, and cancels.
+        IO.Directory.CreateDirectory(IO.Path.Combine(board.Received, IO.Path.GetFileName(file)))
+        Connect(file)
+        Assert.Equal({"Download to target Failed"}, Ui.Messages(Sub() form.btndownload.PerformClick()))
+        Assert.True(form.btndownload.Enabled AndAlso form.SerialPort.IsOpen)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Ui.Run(Sub() form.Close())
         board.Dispose()
