@@ -40,14 +40,7 @@ Public Class Ymodem
             frmmain.Progress.Value = frmmain.Progress.Maximum * k \ blocks
         Next
 
-        Dim answered As Boolean = False
-        For t As Integer = 1 To TRIES
-            frmmain.SerialPort.Write(New Byte() {EOT}, 0, 1)
-            Dim b As Integer = ReadAnswer()
-            If b = ACK Then answered = True : Exit For
-            If b <> NAK Then Return False
-        Next
-        If Not answered Then Return False
+        If Not Send(New Byte() {EOT}) Then Return False
 
         ' An empty block 0 ends the batch.
         Dim last(127) As Byte
@@ -76,8 +69,7 @@ Public Class Ymodem
         Return -1
     End Function
 
-    ' Sends a block with its number, the number's complement and the CRC, high byte first, and
-    ' sends it again on NAK. True on ACK.
+    ' Sends a block with its number, the number's complement and the CRC, high byte first.
     Private Function SendBlock(ByVal start As Byte, ByVal number As Integer, ByVal data() As Byte) As Boolean
         Dim n As Byte = CByte(number And 255)
         Dim sum() As Byte = If(data.Length = 128, crc.SOHComputeChecksumBytes(data), crc.ComputeChecksumBytes(data))
@@ -87,6 +79,11 @@ Public Class Ymodem
         packet(2) = CByte(255 - n)
         data.CopyTo(packet, 3)
         sum.CopyTo(packet, data.Length + 3)
+        Return Send(packet)
+    End Function
+
+    ' Writes the packet, and again on each NAK. True on ACK.
+    Private Function Send(ByVal packet() As Byte) As Boolean
         For t As Integer = 1 To TRIES
             frmmain.SerialPort.Write(packet, 0, packet.Length)
             Dim b As Integer = ReadAnswer()
