@@ -29,8 +29,8 @@ Public Class Board
     End Sub
 
     ''' <summary>
-    ''' The lines the board has printed, one for each command it handled, once the last of them
-    ''' is last or a few seconds have passed.
+    ''' The lines the board has printed, one for each command it handled, once its latest line is
+    ''' last, or a few seconds have passed; at once when last is Nothing.
     ''' </summary>
     Function Log(Optional ByVal last As String = Nothing) As List(Of String)
         Dim sw As Stopwatch = Stopwatch.StartNew()

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Browse, Connect, Run, Erase and closing, through the default instance frmmain against the
+''' Browse, Connect, Run, Erase, closing and Download, through the default instance frmmain against the
 ''' stand-in board.
 ''' </summary>
 Public Class BoardTests

@@ -27,28 +27,30 @@ Module Ui
     ''' </summary>
     Sub Run(ByVal action As Action, Optional ByVal answer As Action(Of Form) = Nothing)
         Dim failure As Exception = Nothing
-        marshal.Invoke(New MethodInvoker(Sub()
-                           Dim handled As New List(Of Form)
-                           Dim timer As New Windows.Forms.Timer With {.Interval = 100}
-                           AddHandler timer.Tick, Sub()
-                                                      For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                                          If answer IsNot Nothing AndAlso f.Modal AndAlso Not handled.Contains(f) Then
-                                                              handled.Add(f)
-                                                              answer(f)
-                                                          End If
-                                                      Next
-                                                  End Sub
-                           timer.Start()
-                           Try
-                               action()
-                           Catch ex As Exception
-                               failure = ex
-                           Finally
-                               timer.Dispose()
-                           End Try
-                       End Sub))
+        marshal.Invoke(New MethodInvoker(Sub() failure = RunHere(action, answer)))
         If failure IsNot Nothing Then Throw New Exception(failure.ToString(), failure)
     End Sub
+
+    ' On the UI thread: runs action while a timer answers the modal windows; gives what it threw.
+    Private Function RunHere(ByVal action As Action, ByVal answer As Action(Of Form)) As Exception
+        Dim handled As New List(Of Form)
+        Dim timer As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(w) w.Modal AndAlso Not handled.Contains(w)).ToList()
+                                       handled.Add(f)
+                                       answer(f)
+                                   Next
+                               End Sub
+        If answer IsNot Nothing Then timer.Start()
+        Try
+            action()
+            Return Nothing
+        Catch ex As Exception
+            Return ex
+        Finally
+            timer.Dispose()
+        End Try
+    End Function
 
     ''' <summary>
     ''' Runs action on the UI thread and gives the texts of the message boxes it showed, each
