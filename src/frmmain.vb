@@ -76,6 +76,8 @@ Public Class frmmain
 
 
         Dim Lgbrush As New System.Drawing.Drawing2D.LinearGradientBrush(New Rectangle(0, 0, Me.Width, Me.Height), Color.LightYellow, Color.LightGoldenrodYellow, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
+        e.Graphics.FillRectangle(Lgbrush, New Rectangle(0, 0, Me.Width, Me.Height))
+        Lgbrush.Dispose()
 
 
     End Sub
@@ -128,7 +130,8 @@ Public Class frmmain
 
     Public Sub Open_serialport()
         Try
-            ' A port must be selected. Only these three exception types are shown to the user.
+            ' With no port selected, SelectedItem is Nothing. Only these four exception types are
+            ' shown to the user.
             SerialPort.PortName = cmbport.SelectedItem.ToString
             SerialPort.BaudRate = 9600
             SerialPort.Parity = IO.Ports.Parity.None
@@ -141,6 +144,8 @@ Public Class frmmain
         Catch ex As UnauthorizedAccessException
             MessageBox.Show(ex.Message)
         Catch ex As IO.IOException
+            MessageBox.Show(ex.Message)
+        Catch ex As NullReferenceException
             MessageBox.Show(ex.Message)
         End Try
     End Sub
@@ -235,9 +240,8 @@ Public Class frmmain
 
         If (System.IO.File.Exists(txtfilepath.Text)) Then
             Dim fs As System.IO.FileStream = New System.IO.FileStream(txtfilepath.Text, IO.FileMode.Open, IO.FileAccess.Read)
-            ' VB array bounds are upper indexes, so this holds fs.Length + 1 bytes. The file must
-            ' be at least 32 bytes long, or index 32 is out of range.
-            Dim btarray(fs.Length) As Byte
+            ' VB array bounds are upper indexes, so this holds 33 bytes, whatever the file's length.
+            Dim btarray(32) As Byte
             btarray(32) = 0 ' null terminate the string
             ' Only the first 24 bytes are read. Bytes 24 to 31 stay zero, so the 32-character ID
             ' ends in null characters, which checkUUID accepts.
@@ -283,9 +287,9 @@ Public Class frmmain
                         Dim resp As String = ""
                         Do While SerialPort.BytesToRead > 0
                             resp &= Chr(SerialPort.ReadByte).ToString()
-                            ' At 9600 baud 8N1 a byte takes 10 bits, about 1.04 ms, so a 1 ms
-                            ' pause lets the next byte arrive.
-                            wait(1)
+                            ' At 9600 baud 8N1 a byte takes 10 bits, about 1.04 ms, so waiting up
+                            ' to 10 ms lets the next byte arrive.
+                            waitForByte(10)
                         Loop
                         If resp.Contains("ID") Then
                             Dim ScriptLines As String() = resp.ToString.Split(Environment.NewLine)
@@ -367,7 +371,7 @@ Public Class frmmain
     End Sub
 
     Private Sub btndownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btndownload.Click
-        Dim i As Byte
+        Dim i As Integer
         btnexit.Enabled = False
         btnwperase.Enabled = False
         btnrun.Enabled = False

@@ -40,7 +40,8 @@ Public Class BoardTests
     <Fact>
     Sub ConnectUnlocksTheLoaderWhenTheIdsMatch()
         Assert.Empty(Connect(board.Firmware(Board.ID)))
-        Assert.Equal({"reset", "id", "unlock"}, board.Log("unlock").Distinct())
+        ' One reset: the reply, paced at 9600 baud, is read whole at the first request.
+        Assert.Equal({"reset", "id", "unlock"}, board.Log("unlock"))
         Assert.True(form.GroupBox2.Enabled)
         Assert.StartsWith("Firmware ID : " & Board.ID, form.Label1.Text)
         Assert.Equal("Device ID : " & Board.ID, form.Label2.Text)
@@ -62,6 +63,12 @@ Public Class BoardTests
         Assert.Empty(board.Log())
         given_back()
 
+        Dim notes As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(notes, "Release notes")
+        Assert.Equal({"The Firmware ID Appears To Be Invalid : Please Contact LorsaLor"}, Connect(notes))
+        IO.File.Delete(notes)
+        given_back()
+
         Assert.Equal({"Device ID Does Not Match Firmware ID: Please Contact LorsaLor", "Unable to connect to Target"},
                      Connect(board.Firmware("FEDCBA9876543210FEDCBA98")))
         Assert.Equal(Color.Black, form.Label1.ForeColor)
@@ -70,6 +77,11 @@ Public Class BoardTests
 
         board.Freeze()
         Assert.Equal({"Unable to connect to Target"}, Connect(board.Firmware(Board.ID)))
+        given_back()
+
+        ' The same file, with the port list that Initializeports leaves when there is no port.
+        Ui.Run(Sub() form.cmbport.DataSource = New String() {})
+        Assert.Equal("Unable to connect to Target", Ui.Messages(Sub() form.btnconnect.PerformClick()).Last())
         given_back()
     End Sub
 

@@ -28,7 +28,7 @@ Public Class Crc16Ccitt
     ' Computes the CRC checksum for a sequence of bytes. 
     Public Function ComputeChecksumBytes(ByVal bytes() As Byte) As Byte()
         Dim i As Integer
-        Dim crc As UInt16 = 0
+        Dim crc As UInt16 = initialValue
         For i = 0 To bytes.Length - 1
             crc = ComputeChecksum(crc, bytes(i))
         Next i
@@ -40,7 +40,7 @@ Public Class Crc16Ccitt
     End Function 'ComputeChecksumBytes 
 
     Public Function SOHComputeChecksumBytes(ByVal bytes() As Byte) As Byte()
-        Dim crc As UInt16 = 0
+        Dim crc As UInt16 = initialValue
         ' Reads exactly 128 bytes. A shorter array throws, and extra bytes are ignored.
         For i = 0 To 127
             crc = ComputeChecksum(crc, bytes(i))
