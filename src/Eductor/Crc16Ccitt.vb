@@ -4,13 +4,13 @@ Public Class Crc16Ccitt
     Dim table(255) As UInt16
     Dim initialValue As UInt16 = 0
 
-    Public Function ComputeChecksum(ByVal CRCin As UInt16, ByVal bytes As Byte) As UInt16
+    Public Function ComputeChecksum(ByVal CRCin As UInt16, ByVal value As Byte) As UInt16
 
         Dim crc As Integer = CRCin
         ' Bit 256 marks the end of the byte. Each shift moves one data bit into bit 256, and the
         ' loop stops when the marker reaches 65536, so it runs exactly eight times. For example,
         ' 65 becomes 321, then 82176.
-        Dim c As Integer = (bytes Or CInt(256))
+        Dim c As Integer = (value Or 256)
         Do
             crc <<= 1
             c <<= 1
@@ -58,7 +58,7 @@ Public Class Crc16Ccitt
             a = CType(i << 8, UInt16)
             For j As Integer = 0 To 6
                 If (((temp Xor a) And 32768) <> 0) Then
-                    temp = CUShort(temp << 1 Xor 4129)
+                    temp = CUShort(temp << 1 Xor poly)
                 Else
                     temp = CUShort(temp << 1)
                 End If
