@@ -14,11 +14,11 @@ Public Class frmmain
     Dim Loaderstatus As Byte
 
 
-    Private Sub ProgressBar1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Progress.Click
+    Private Sub Progress_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Progress.Click
 
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnwperase.Click
+    Private Sub btnwperase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnwperase.Click
 
         SerialPort.Write("4")
         wait(1000)
@@ -26,7 +26,7 @@ Public Class frmmain
 
     End Sub
 
-    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnrun.Click
+    Private Sub btnrun_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnrun.Click
         ' After the run command the device leaves the loader, so the port is released and the
         ' connect controls come back.
         SerialPort.Write("3")
@@ -72,7 +72,7 @@ Public Class frmmain
 
 
 
-    Private Sub Form1_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmmain_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
 
         Dim Lgbrush As New System.Drawing.Drawing2D.LinearGradientBrush(New Rectangle(0, 0, Me.Width, Me.Height), Color.LightYellow, Color.LightGoldenrodYellow, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
@@ -420,7 +420,7 @@ Public Class frmmain
 
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnerase.Click
+    Private Sub btnerase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnerase.Click
         SerialPort.Write("5")
 
         wait(1000)
