@@ -249,7 +249,7 @@ Public Class frmmain
             Dim UUID As String = ""
             Dim ctr As Integer = 0
             Do Until ctr >= 32
-                UUID &= Chr(btarray(ctr)).ToString
+                UUID &= Chr(btarray(ctr))
                 ctr += 1
             Loop
 
@@ -286,13 +286,13 @@ Public Class frmmain
                         waitForByte(100)
                         Dim resp As String = ""
                         Do While SerialPort.BytesToRead > 0
-                            resp &= Chr(SerialPort.ReadByte).ToString()
+                            resp &= Chr(SerialPort.ReadByte)
                             ' At 9600 baud 8N1 a byte takes 10 bits, about 1.04 ms, so waiting up
                             ' to 10 ms lets the next byte arrive.
                             waitForByte(10)
                         Loop
                         If resp.Contains("ID") Then
-                            Dim ScriptLines As String() = resp.ToString.Split(Environment.NewLine)
+                            Dim ScriptLines As String() = resp.Split(Environment.NewLine)
                             Dim i As Integer
                             For i = 0 To ScriptLines.Length - 1 ' - 1 step for some reason it gives 0 for loop + 1
                                 'isolate id
@@ -315,8 +315,7 @@ Public Class frmmain
                                             SerialPort.Write(Chr(&H7F))
                                             wait(100)
                                             Do While SerialPort.BytesToRead > 0
-                                                Dim temp As Byte = SerialPort.ReadByte
-                                                If temp = &HF7 Then
+                                                If SerialPort.ReadByte = &HF7 Then
                                                     Loaderstatus = 1 'We got the required response.Stop everything expect going to bootloader
                                                     GroupBox2.Enabled = True
                                                     ' Setting bytctr, tries and i past their limits ends
@@ -393,9 +392,7 @@ Public Class frmmain
         Console.WriteLine()
 
         Dim ym As New Ymodem
-        Dim sts As Boolean
-        sts = ym.YmodemUploadFile(txtfilepath.Text)
-        If sts = True Then
+        If ym.YmodemUploadFile(txtfilepath.Text) Then
             MsgBox("Download to target successful")
         Else
             MsgBox("Download to target Failed")
